@@ -1,0 +1,17 @@
+CREATE TABLE equipamento (cod_equipamento INT AUTO_INCREMENT PRIMARY KEY, desc_equipamento VARCHAR(50), ip VARCHAR(50), porta VARCHAR(50), cod_empresa INT NOT NULL DEFAULT 0, tipo_equipamento VARCHAR(150), nfr VARCHAR(50), caminho VARCHAR(250), UNIQUE INDEX ip (ip));
+CREATE TABLE marcacao (id INT AUTO_INCREMENT PRIMARY KEY, nfr VARCHAR(50), hora VARCHAR(15), data DATETIME, pis VARCHAR(150), nsr INT DEFAULT 0);
+CREATE TABLE config (integrado BIT DEFAULT 0, caminhoBase VARCHAR(255));
+CREATE TABLE colaborador (codInterno INT AUTO_INCREMENT PRIMARY KEY, nome VARCHAR(50), pis VARCHAR(50), codEmpresa INT DEFAULT 0, todosEquipamentos INT DEFAULT 0);
+CREATE TABLE colaboradoresEquipamento (codInternoColaboradores INT, codInternoEquipamento INT, referencia INT AUTO_INCREMENT PRIMARY KEY);
+CREATE TABLE usuario (cod_user INT AUTO_INCREMENT PRIMARY KEY, nome VARCHAR(50), login VARCHAR(50), senha VARCHAR(50));
+CREATE TABLE configEquip (codConfig INT AUTO_INCREMENT PRIMARY KEY, codEquip INT DEFAULT 0);
+CREATE TABLE empresa (cod_empresa INT NOT NULL PRIMARY KEY, razao VARCHAR(50));
+CREATE TABLE biometria (codigo INT AUTO_INCREMENT PRIMARY KEY, codFunc VARCHAR(50));
+CREATE TABLE setor (codigoInterno INT AUTO_INCREMENT PRIMARY KEY, setor VARCHAR(255));
+INSERT INTO equipamento (desc_equipamento, ip, porta, cod_empresa, tipo_equipamento, nfr, caminho) VALUES ('Portaria', 'relogio-portaria', '3000', 1, '14', '00004003650012345', 'C:\\afd');
+INSERT INTO marcacao (nfr, hora, data, pis, nsr) VALUES ('00004003650012345', '08:00', '2026-01-05', '12345678901', 7);
+INSERT INTO config (integrado, caminhoBase) VALUES (1, 'C:\\base');
+INSERT INTO colaborador (nome, pis, codEmpresa, todosEquipamentos) VALUES ('Maria', '12345678901', 1, -1);
+INSERT INTO usuario (nome, login, senha) VALUES ('Administrador', 'admin', '1234');
+INSERT INTO configEquip (codEquip) VALUES (1);
+INSERT INTO empresa (cod_empresa, razao) VALUES (1, 'Empresa');
