@@ -38,8 +38,7 @@ Public Class Jobs
 		Dim pasta As String = NovaPasta()
 
 		Using programa As Process = Inicia(pasta, "close")
-			Dim janela As String = Xdotool("search --sync --name ""Bem vindo ao DorsanexRep""").Split(vbLf)(0)
-			Xdotool("windowfocus --sync " & janela)
+			TelaDeBoasVindas()
 			For Each campo As String In {"mysql", Servidor, banco, "dorsanex", "SENHA_PADRAO"}
 				Xdotool("type --delay 20 """ & campo & """")
 				Xdotool("key Tab")
@@ -50,6 +49,25 @@ Public Class Jobs
 
 		Assert.Equal({"mysql", Servidor, banco}, File.ReadAllLines(Path.Combine(pasta, "config.ini")))
 		Assert.Equal(78, Vs(banco))
+	End Sub
+
+	<Fact>
+	Public Sub Job3_CancelarNaTelaNaoGravaConfigIniEEncerra()
+		Dim pasta As String = NovaPasta()
+
+		Using programa As Process = Inicia(pasta, "close")
+			TelaDeBoasVindas()
+			Xdotool("key Escape")
+			Assert.True(programa.WaitForExit(90000))
+		End Using
+
+		Assert.False(File.Exists(Path.Combine(pasta, "config.ini")))
+	End Sub
+
+	'Espera a tela e lhe dá o foco do teclado
+	Private Shared Sub TelaDeBoasVindas()
+		Dim janela As String = Xdotool("search --sync --name ""Bem vindo ao DorsanexRep""").Split(vbLf)(0)
+		Xdotool("windowfocus --sync " & janela)
 	End Sub
 
 	Private Shared Function Xdotool(ByVal argumentos As String) As String
