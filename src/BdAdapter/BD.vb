@@ -83,6 +83,7 @@ Namespace Global.BdAdapter
 			End Try
 		End Function
 
+		'Criada só em Conectar: onde o OleDb não existe (Mono) o construtor já lança, e Conectar responde False
 		Private Function NovaConexao() As DbConnection
 			Select Case _tipoBanco
 				Case EnumTipoBanco.access
