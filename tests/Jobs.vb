@@ -17,6 +17,7 @@ Public Class Jobs
 		Assert.Equal(78, Vs(banco))
 		Assert.Equal("varchar(150) DEFAULT NULL", Coluna(banco, "equipamento", "footer"))
 		Assert.Equal("int(11) NOT NULL auto_increment", Coluna(banco, "logmarc", "id"))
+		Assert.Equal("varchar(15) DEFAULT NULL", Coluna(banco, "logmarc", "hora"))
 		Assert.Equal("varchar(50) NOT NULL", Coluna(banco, "marcacao", "chaveUniqueMarc"))
 		Assert.Null(Coluna(banco, "marcacao", "id"))
 		Assert.Equal("longtext DEFAULT NULL", Coluna(banco, "spmbFotosColaboradores", "foto"))

@@ -14,8 +14,8 @@ Public Class RegrasDoBD
 		Dim nst As New SqlStatement
 		nst.tabela = New Table("perfil", "")
 		nst.id = id
-		nst.campos.Add(New Campo("nome", DbType.String, 150, False))
-		nst.campos.Add(New Campo("criado", DbType.Date, 8, True))
+		nst.campos.Add(New Campo("nome", DbType.String, 150, True))
+		nst.campos.Add(New Campo("criado", DbType.Date, 8, False))
 		Return nst
 	End Function
 

@@ -143,7 +143,7 @@ Namespace Global.BdAdapter
 			Dim colunas As New List(Of String)
 			If nst.id IsNot Nothing Then colunas.Add(nst.id.nome & " " & DefinicaoId(nst.id))
 			For Each campo As Campo In nst.campos
-				colunas.Add(campo.nome & " " & DefinicaoCampo(campo.tipo, campo.tamanho, campo.nulo, Nothing))
+				colunas.Add(campo.nome & " " & DefinicaoCampo(campo.tipo, campo.tamanho, Not campo.naoNulo, Nothing))
 			Next
 			Return "CREATE TABLE " & nst.tabela.nome & " (" & String.Join(", ", colunas) & ")"
 		End Function

@@ -17,17 +17,18 @@ Namespace Global.BdAdapter.MapObjects
 		End Sub
 	End Class
 
+	'Com naoNulo False a coluna aceita NULL, como nas tabelas que CriaBancoSqlServer cria
 	Public Class Campo
 		Public nome As String
 		Public tipo As DbType
 		Public tamanho As Integer
-		Public nulo As Boolean
+		Public naoNulo As Boolean
 
-		Public Sub New(ByVal nome As String, ByVal tipo As DbType, ByVal tamanho As Integer, ByVal nulo As Boolean)
+		Public Sub New(ByVal nome As String, ByVal tipo As DbType, ByVal tamanho As Integer, ByVal naoNulo As Boolean)
 			Me.nome = nome
 			Me.tipo = tipo
 			Me.tamanho = tamanho
-			Me.nulo = nulo
+			Me.naoNulo = naoNulo
 		End Sub
 	End Class
 
