@@ -84,7 +84,7 @@ Public Class Form1
 							db.AddField("equipamento", "footer", DbType.String, 150, True, "")
 							db.AddField("equipamento", "layout", DbType.String, 150, True, "")
 							tryCatch("update equipamento set caminho = caminho & '\'")
-							If tryCatch("update banco set vs = 1") Then
+							If Not tryCatch("update banco set vs = 1") Then
 
 								tryCatch("insert into banco(vs) values (1)")
 
@@ -822,22 +822,21 @@ Public Class Form1
 							End If
 
 							db.CreateCommand("Select cod_user,senha From usuario")
-							Dim ListaUsuarios As String = ""
+							Dim ListaUsuarios As New List(Of String())
 
 							Using dr As Common.DbDataReader = db.RetornaReader
 								If dr.HasRows Then
 									While dr.Read
 
 										Dim cod_user As String = dr("cod_user")
-										Dim senha As String = dr("senha")
-										ListaUsuarios &= (dr("cod_user") & "*" & dr("senha") & "|")
+										Dim senha As String = If(IsDBNull(dr("senha")), Nothing, dr("senha"))
+										ListaUsuarios.Add({cod_user, senha})
 									End While
 								End If
 							End Using
 
-							For Each user As String In ListaUsuarios.Split("|")
-								Dim us() As String = user.Split("*")
-								If user <> "" Then
+							For Each us() As String In ListaUsuarios
+								If us(1) IsNot Nothing Then
 									Dim senha As String = Criptografia.Criptografar(us(1))
 									If senha.Length > 150 Then senha = senha.Substring(0, 150)
 									Try
@@ -1014,6 +1013,7 @@ Public Class Form1
 
 						Catch ex As Exception
 							ListBox1.Items.Add("Atenção: Falha grave ao atualizar para a versão 59")
+							Exit While
 						End Try
 
 						tryCatch("update banco set vs =59")

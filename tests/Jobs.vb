@@ -145,11 +145,16 @@ Public Class Jobs
 	Public Sub Versoes48e49_NfrESenhaFicamCriptografados()
 		Dim banco As String = NovoBanco(47)
 		Dim pasta As String = NovaPasta(banco)
+		'senha com os caracteres * e |, e usuário sem senha
+		Comando(banco, "INSERT INTO usuario (login, senha) VALUES ('ana', @p0), ('novo', NULL)", "a*b|c")
 
 		Assert.True(Executa(pasta, "close"))
 
 		Assert.Equal(Criptografia.Criptografar("00004003650012345"), Comando(banco, "SELECT nfr FROM equipamento"))
-		Assert.Equal(Criptografia.Criptografar("1234"), Comando(banco, "SELECT senha FROM usuario"))
+		Assert.Equal(Criptografia.Criptografar("1234"), Comando(banco, "SELECT senha FROM usuario WHERE login = 'admin'"))
+		Assert.Equal(Criptografia.Criptografar("a*b|c"), Comando(banco, "SELECT senha FROM usuario WHERE login = 'ana'"))
+		Assert.Equal(DBNull.Value, Comando(banco, "SELECT senha FROM usuario WHERE login = 'novo'"))
+		Assert.Equal(78, Vs(banco))
 	End Sub
 
 	<Fact>
