@@ -544,7 +544,7 @@ Public Class Form1
 							End Try
 
 							Try
-								If db.TipoBanco = EnumTipoBanco.Access Or db.TipoBanco = EnumTipoBanco.Sqlserver Then
+								If db.TipoBanco = EnumTipoBanco.access Or db.TipoBanco = EnumTipoBanco.sqlserver Then
 									db.CreateCommand("SELECT distinct * INTO marcacao1 FROM marcacao")
 									db.ExecuteSql()
 
@@ -738,7 +738,7 @@ Public Class Form1
 					Case 45
 						Try
 
-							If db.TipoBanco = EnumTipoBanco.MySql Then
+							If db.TipoBanco = EnumTipoBanco.mysql Then
 								tryCatch("alter table equipamento MODIFY header varchar(250)")
 							Else
 								tryCatch("alter table equipamento alter column header varchar(250)")
@@ -767,7 +767,7 @@ Public Class Form1
 					Case 47
 						Try
 
-							If db.TipoBanco = EnumTipoBanco.MySql Then
+							If db.TipoBanco = EnumTipoBanco.mysql Then
 								tryCatch("alter table equipamento MODIFY nfr varchar(100)")
 							Else
 								tryCatch("alter table equipamento alter column nfr varchar(100)")
@@ -815,7 +815,7 @@ Public Class Form1
 					Case 48
 						Try
 
-							If db.TipoBanco = EnumTipoBanco.MySql Then
+							If db.TipoBanco = EnumTipoBanco.mysql Then
 								tryCatch("alter table usuario MODIFY senha varchar(150)")
 							Else
 								tryCatch("alter table usuario alter column senha varchar(150)")
@@ -860,7 +860,7 @@ Public Class Form1
 					Case 49
 						Try
 
-							If db.TipoBanco = EnumTipoBanco.Access Or db.TipoBanco = EnumTipoBanco.Sqlserver Then
+							If db.TipoBanco = EnumTipoBanco.access Or db.TipoBanco = EnumTipoBanco.sqlserver Then
 								tryCatch("DROP INDEX nsr ON marcacao")
 							End If
 
@@ -886,7 +886,7 @@ Public Class Form1
 						End Try
 					Case 51
 						Try
-							If db.TipoBanco = EnumTipoBanco.MySql Then
+							If db.TipoBanco = EnumTipoBanco.mysql Then
 								tryCatch("alter table equipamento MODIFY ip varchar(250)")
 							Else
 								tryCatch("alter table equipamento alter column ip varchar(250)")
